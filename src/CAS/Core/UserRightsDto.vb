@@ -1,0 +1,7 @@
+Namespace Cylaza.Mediware.CAS.Core
+
+    Public Class UserRightsDto
+        Public Property Delete As Boolean
+    End Class
+
+End Namespace
