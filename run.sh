@@ -25,6 +25,10 @@ fi
 
 # --- database: a fresh one with the schema and sample data ---
 cluster=$(pg_lsclusters -h | awk 'NR==1 {print $1" "$2}')
+if [ -z "$cluster" ]; then
+  cluster="$(ls /usr/lib/postgresql | sort -n | tail -1) main"
+  pg_createcluster $cluster >/dev/null
+fi
 pg_conftool $cluster set port "$DB_PORT"
 pg_ctlcluster $cluster restart
 pgsu() { runuser -u postgres -- psql -p "$DB_PORT" -v ON_ERROR_STOP=1 -qc "$1"; }
@@ -89,5 +93,10 @@ echo "Page:    $SITE_URL/Ayurveda/AyurvedaHome.aspx"
 if [ "${1:-start}" = test ]; then
   dotnet build tests/Tests.vbproj -c Release -nologo -v q
   runner=$(ls -d ~/.nuget/packages/nunit.consolerunner/*/tools | tail -1)
-  mono "$runner/nunit3-console.exe" tests/bin/Release/net48/Tests.dll --noresult
+  set +e
+  mono "$runner/nunit3-console.exe" tests/bin/Release/net48/Tests.dll --noresult | tee "$top/.nginx/tests.log"
+  status=${PIPESTATUS[0]}
+  set -e
+  sed -n 's/.*Test Count: [0-9]*, Passed: \([0-9]*\), Failed: \([0-9]*\).*/\1 passed, \2 failed/p' "$top/.nginx/tests.log"
+  exit "$status"
 fi
