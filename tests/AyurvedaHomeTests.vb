@@ -123,7 +123,7 @@ Public Class AyurvedaHomeTests
     Public Sub AppointmentSummary_CountsBookingsByState()
         AddSchedule("T1", "09:00", "12:00", 15)
         AddBooking("T1", "09:00", "09:15", "KNOWN")
-        AddBooking("T1", "09:15", "09:30", "CANCELLED", cancel:="Y")
+        AddBooking("T1", "09:15", "09:30", "CANCELLED", cancel:="Y", patientNo:=Nothing)
         AddBooking("T1", "09:30", "09:45", "CONFIRMED", confirm:="Y")
         AddBooking("T1", "09:45", "10:00", "NEW", patientNo:=Nothing)
 
