@@ -169,15 +169,16 @@ Public Class AyurvedaHomeTests
     Public Sub Paging_ByColumn_WithSchedulesOfOneMachineStacked()
         AddSchedule("T1", "09:00", "09:30", 15)
         AddSchedule("T2", "09:00", "09:30", 15)
-        Dim main As String = Schedule(",T1,T2", page:="1", displayCount:="1")("MainData")
+        AddSchedule("T3", "09:00", "09:30", 15)
+        Dim main As String = Schedule(",T1,T2,T3", page:="1", displayCount:="1")("MainData")
         StringAssert.Contains("data-ecod='T2'", main)
-        StringAssert.DoesNotContain("data-ecod='T1'", main)
-        StringAssert.Contains("id='txtPageCount' value='1'", main)
+        StringAssert.DoesNotMatch("data-ecod='T[13]'", main)
+        StringAssert.Contains("id='txtPageCount' value='2'", main)
 
         AddSchedule("T1", "14:00", "14:30", 15)
-        main = Schedule(",T1")("MainData")
-        Assert.That(Regex.Matches(main, "class='DoctorHead'").Count, [Is].EqualTo(1))
-        StringAssert.IsMatch("09:15[\s\S]*Next Schedule[\s\S]*14:00", main)
+        main = Schedule(",T1,T2", displayCount:="2")("MainData")
+        Assert.That(Regex.Matches(main, "class='DoctorHead'").Count, [Is].EqualTo(2))
+        StringAssert.IsMatch("09:15[^H]*Next Schedule[^H]*14:00[\s\S]*data-ecod='T2'", main)
     End Sub
 
     <Test>
