@@ -2,10 +2,12 @@
 # bash run.sh start : installs what is missing, starts PostgreSQL (schema and sample data), builds,
 #                     lays out the web root and serves it with fastcgi-mono-server4 behind nginx.
 # bash run.sh test  : the same, then builds and runs the tests against the served site.
-# Settings (environment): DB_PORT (5432), WEB_PORT (8080), FCGI_PORT (9000), WEBROOT (./webroot).
+# Settings (environment): ADDRESS (127.0.0.1) that nginx and fastcgi listen on, DB_PORT (5432),
+# WEB_PORT (8080), FCGI_PORT (9000), WEBROOT (./webroot).
 set -euo pipefail
 cd "$(dirname "$0")"
 top=$(pwd)
+ADDRESS=${ADDRESS:-127.0.0.1}
 DB_PORT=${DB_PORT:-5432}
 WEB_PORT=${WEB_PORT:-8080}
 FCGI_PORT=${FCGI_PORT:-9000}
@@ -51,7 +53,7 @@ cp src/bin/Release/net48/*.dll stubs/bin/Release/net48/Stubs.dll "$WEBROOT/bin/"
 sed -i "s/Port=5432;/Port=$DB_PORT;/" "$WEBROOT/Web.config"
 
 # --- serve ---
-pkill -f "fastcgi-mono-server4.*tcp:127.0.0.1:$FCGI_PORT" || true
+pkill -f "fastcgi-mono-server4.*tcp:$ADDRESS:$FCGI_PORT" || true
 [ -f "$top/.nginx.pid" ] && kill "$(cat "$top/.nginx.pid")" 2>/dev/null || true
 mkdir -p "$top/.nginx"
 cat > "$top/.nginx/nginx.conf" <<CONF
@@ -67,10 +69,10 @@ http {
   uwsgi_temp_path $top/.nginx/uwsgi;
   scgi_temp_path $top/.nginx/scgi;
   server {
-    listen 127.0.0.1:$WEB_PORT;
+    listen $ADDRESS:$WEB_PORT;
     root $WEBROOT;
     location / {
-      fastcgi_pass 127.0.0.1:$FCGI_PORT;
+      fastcgi_pass $ADDRESS:$FCGI_PORT;
       include /etc/nginx/fastcgi_params;
       fastcgi_param PATH_INFO "";
       fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
@@ -80,8 +82,8 @@ http {
 CONF
 sleep 1
 nginx -c "$top/.nginx/nginx.conf"
-nohup fastcgi-mono-server4 /applications=/:"$WEBROOT" /socket=tcp:127.0.0.1:"$FCGI_PORT" > "$top/.nginx/fastcgi.log" 2>&1 &
-export SITE_URL="http://127.0.0.1:$WEB_PORT"
+nohup fastcgi-mono-server4 /applications=/:"$WEBROOT" /socket=tcp:"$ADDRESS:$FCGI_PORT" > "$top/.nginx/fastcgi.log" 2>&1 &
+export SITE_URL="http://$ADDRESS:$WEB_PORT"
 for _ in $(seq 60); do
   curl -sf -o /dev/null "$SITE_URL/SignIn.axd" && break
   sleep 1
