@@ -1,7 +1,7 @@
 Namespace Cylaza.Mediware.CAS.Domain
 
     ''' <summary>
-    ''' Slot blocks under the names the doctor schedule reads.
+    ''' The machines' slot blocks under the names the doctor schedule reads; blocks carry no hospital.
     ''' </summary>
     Public Class AppBlockBLL
 

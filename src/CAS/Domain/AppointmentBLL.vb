@@ -1,7 +1,7 @@
 Namespace Cylaza.Mediware.CAS.Domain
 
     ''' <summary>
-    ''' Bookings as the doctor schedule reads them: the machines' bookings.
+    ''' The machines' bookings for the doctor schedule; bookings carry no hospital, so it does not narrow them.
     ''' </summary>
     Public Class AppointmentBLL
 
