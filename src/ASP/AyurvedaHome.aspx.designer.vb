@@ -46,7 +46,7 @@ Namespace ASP
         <DebuggerNonUserCode()>
         Private Sub __BuildControlContent1(ByVal __ctrl As Control)
             Dim parser As IParserAccessor = __ctrl
-            parser.AddParsedSubObject(Me.CreateResourceBasedLiteralControl(0, 4328, True))
+            parser.AddParsedSubObject(Me.CreateResourceBasedLiteralControl(0, 4384, True))
         End Sub
 
         <DebuggerNonUserCode()>
@@ -200,10 +200,10 @@ Namespace ASP
             Dim selectAll As HtmlInputCheckBox
             Dim grid As DataGrid
             Dim parser As IParserAccessor = __ctrl
-            parser.AddParsedSubObject(Me.CreateResourceBasedLiteralControl(4328, 145, True))
+            parser.AddParsedSubObject(Me.CreateResourceBasedLiteralControl(4384, 145, True))
             selectAll = Me.__BuildControlchkSelectAllMachines()
             parser.AddParsedSubObject(selectAll)
-            parser.AddParsedSubObject(Me.CreateResourceBasedLiteralControl(4473, 118, True))
+            parser.AddParsedSubObject(Me.CreateResourceBasedLiteralControl(4529, 118, True))
             grid = Me.__BuildControlgrdMachines()
             parser.AddParsedSubObject(grid)
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & "                            </div>" & vbCrLf & "                        </div>" & vbCrLf & "                    "))
@@ -319,15 +319,15 @@ Namespace ASP
         End Sub
 
         Private Sub __RenderContent2(ByVal __w As HtmlTextWriter, ByVal parameterContainer As Control)
-            Me.WriteUTF8ResourceString(__w, 4591, 138, True)
+            Me.WriteUTF8ResourceString(__w, 4647, 138, True)
             __w.Write(System.DateTime.Today.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
             __w.Write("' />" & vbCrLf & "            ")
             parameterContainer.Controls(0).RenderControl(__w)
             __w.Write(vbCrLf & "            <input type=""hidden"" id=""txtScreenView"" value=""DAY"" />" & vbCrLf & "            <div id=""DoctorsListDiv"" style="""">" & vbCrLf & "                ")
             parameterContainer.Controls(1).RenderControl(__w)
-            Me.WriteUTF8ResourceString(__w, 4729, 409, True)
+            Me.WriteUTF8ResourceString(__w, 4785, 409, True)
             parameterContainer.Controls(2).RenderControl(__w)
-            Me.WriteUTF8ResourceString(__w, 5138, 31, True)
+            Me.WriteUTF8ResourceString(__w, 5194, 31, True)
         End Sub
 
         <DebuggerNonUserCode()>
