@@ -134,9 +134,9 @@ Partial Class AV_AyurvedaHome
                 Return Nothing
             End If
 
-            ' Counts schedule rows, not machines, so column width and the page count below follow
-            ' the row total.
-            SchTotalSlot = dtSch.Rows.Count
+            ' Counts machines, not schedule rows, so column width and the page count below follow
+            ' the columns drawn.
+            SchTotalSlot = dtSch.DefaultView.ToTable(True, "MachineCode").Rows.Count
             ' Page and DisplayCount are converted from strings. A non-numeric value throws and
             ' ends in the failure text from the Catch.
             nCurrentPage = paramData("Page")
@@ -160,9 +160,9 @@ Partial Class AV_AyurvedaHome
                 For Each rowSchedule As DataRow In machCodes
                     SchSlotsBooked += 1
 
-                    ' While a machine's column is open, each further schedule row of the same
-                    ' machine undoes the increment. Those rows stack in one column under a "Next
-                    ' Schedule" separator instead of taking a new column number.
+                    ' Each further schedule row of the same machine undoes the increment. Those rows
+                    ' stack in one column under a "Next Schedule" separator instead of taking a new
+                    ' column number.
                     If lastDocCode <> "" And machCount > 1 Then
                         SchSlotsBooked = SchSlotsBooked - 1
                     End If
@@ -273,10 +273,10 @@ Partial Class AV_AyurvedaHome
                                 strBuilder.AppendLine("<div id='Blk" & slotIndex & "_" & HttpUtility.HtmlEncode(rowSchedule("MachineCode").ToString) & "' " & ClassExtraStr & " class='" & ClassStr & "'  >" & BookString & "<span class='AppTime'>" & TimeSlot.ToString("HH:mm", CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(StrConv(BlockRemarks, VbStrConv.ProperCase)) & " ")
                                 strBuilder.AppendLine("</div>")
                                 If BookSlot > 1 Then
-                                    ' A multi-slot entry adds its slot count on top of the +1 per
-                                    ' drawn slot: a 3-slot booking given token 5 makes the next
-                                    ' slot token 9.
-                                    dTokenNo += (BookSlot)
+                                    ' A multi-slot entry adds the slots it covers after its
+                                    ' first: a 3-slot booking given token 5 makes the next slot
+                                    ' token 8.
+                                    dTokenNo += (BookSlot - 1)
                                 End If
 
                                 ClassExtraStr = ""
@@ -293,7 +293,7 @@ Partial Class AV_AyurvedaHome
                                         If BookSlot = 0 Then BookSlot = 1
                                         slotTokenCount = BookSlot
                                         If BookSlot > 1 Then
-                                            dTokenNo += (BookSlot)
+                                            dTokenNo += (BookSlot - 1)
                                         End If
                                         ClassExtraStr = ""
                                         If BookSlot > 1 Then
@@ -375,7 +375,7 @@ Partial Class AV_AyurvedaHome
                                             strBuilder.AppendLine("<div id='AppNewSlot" & slotIndex & "_" & HttpUtility.HtmlEncode(rowSchedule("MachineCode").ToString) & "' " & ClassExtraStr & " class='" & ClassStr & "'  >" & BookString & "<span class='AppTime'>" & TimeSlot.ToString("HH:mm", CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(StrConv(BlockRemarks, VbStrConv.ProperCase)) & strNoOfPatients & " ")
                                             strBuilder.AppendLine("</div>")
                                             If BookSlot > 1 Then
-                                                dTokenNo += (BookSlot)
+                                                dTokenNo += (BookSlot - 1)
                                             End If
                                             ClassExtraStr = ""
 
@@ -467,7 +467,7 @@ Partial Class AV_AyurvedaHome
                                         strBuilder.AppendLine("<div id='AppNewSlot" & slotIndex & "_" & HttpUtility.HtmlEncode(rowSchedule("MachineCode").ToString) & "' " & ClassExtraStr & " class='" & ClassStr & "'  >" & BookString & "<span class='AppTime'>" & TimeSlot.ToString("HH:mm", CultureInfo.InvariantCulture) & "</span> - " & HttpUtility.HtmlEncode(StrConv(BlockRemarks, VbStrConv.ProperCase)) & strNoOfPatients & " ")
                                         strBuilder.AppendLine("</div>")
                                         If BookSlot > 1 Then
-                                            dTokenNo += (BookSlot)
+                                            dTokenNo += (BookSlot - 1)
                                         End If
 
                                         ClassExtraStr = ""
@@ -504,7 +504,7 @@ Partial Class AV_AyurvedaHome
                         Next
                         strBuilder.AppendLine("<div class='WCPer'></div>")
                         strBuilder.AppendLine("<input type='hidden' id='txtCurPage' value='" & nCurrentPage & "'/>")
-                        ' Last zero-based page index: 15 rows at 7 per page give 2.
+                        ' Last zero-based page index: 15 machines at 7 per page give 2.
                         strBuilder.AppendLine("<input type='hidden' id='txtPageCount' value='" & Math.Ceiling(SchTotalSlot / nDisplayCount) - 1 & "'/>")
                         strBuilder.AppendLine("<input type='hidden' id='txtCurDate' value='" & sDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & "'/>")
                         ' Closes DocDiv and divDocOuter after a machine's only schedule or after
@@ -521,6 +521,7 @@ Partial Class AV_AyurvedaHome
                             strBuilder.AppendLine(" </div>")
                         End If
                     End If
+                    lastDocCode = rowSchedule("MachineCode")
                     ' Every schedule row adds its machine code, including rows off the current
                     ' page, so a machine with two schedules appears twice.
                     AllMachStr = AllMachStr + rowSchedule("MachineCode").ToString & ","
@@ -600,6 +601,8 @@ Partial Class AV_AyurvedaHome
             End If
             ' The Hospital argument is always replaced by the session value.
             Hospital = Session("HoCode")
+            ' Unblocking is offered only with the UNBLOCKAPP menu right, granted exactly once.
+            userRits.Delete = (New MenuBLL).GetUserMenuData(Hospital, Session("UserCode"), Session("UserName"), "AV", "S", "").Select("[CMENU_UNIQUEID]='UNBLOCKAPP'").Count = 1
 
             dtSch = objCssdBLL.GetScheduleForMachine(sMachines, ddate, ddate, Session("HoCode"))
             dtApp = objAppBLL.GetAppointmentAsDt(sMachines, ddate, ddate, Hospital)
@@ -712,6 +715,7 @@ Partial Class AV_AyurvedaHome
                                 BookSlot = 1
                             End If
                             dtFrom = dtFrom.AddMinutes(row("SlotDuation") * BookSlot)
+                            BookSlot = 1
                         End While
                         ' appblck footer
                         strBuilder.AppendLine("<div class='WCPer' style='height:50px;float:left;'>&nbsp;</div>")
