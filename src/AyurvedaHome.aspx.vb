@@ -174,8 +174,8 @@ Partial Class AV_AyurvedaHome
                         DispBookSlot = IIf(SchTotalSlot < nDisplayCount, SchTotalSlot, nDisplayCount)
                         TimeSlot = rowSchedule("FromTime")
                         If lastDocCode = "" Or machCount = 1 Then
-                            ' Column width is 100 divided by the smaller of the row total and the
-                            ' page size, truncated: 3 rows give 33%.
+                            ' Column width is 100 divided by the smaller of the machine count and
+                            ' the page size, truncated: 3 machines give 33%.
                             strBuilder.Append("<div class='divDocOuter' style='width:" & IIf(SchTotalSlot < nDisplayCount, Int(100 / SchTotalSlot), Int(100 / nDisplayCount)) & "%'>")
                             strBuilder.AppendLine("<div title='" & HttpUtility.HtmlEncode(StrConv(rowSchedule("MachineName"), VbStrConv.ProperCase)) & "' class='DoctorHead'>" & HttpUtility.HtmlEncode(StrConv(rowSchedule("MachineName"), VbStrConv.ProperCase)) & "</div>")
                             strBuilder.AppendLine("    <div class='DocDiv' id='DocDiv" & SchSlotsBooked & "'>")
