@@ -124,23 +124,17 @@ Namespace ASP
 
         <DebuggerNonUserCode()>
         Private Sub __BuildControl__control9(ByVal __ctrl As Control)
-            Dim machineCheckBox As HtmlInputCheckBox
-            Dim machineCode As HtmlInputHidden
             Dim parser As IParserAccessor = __ctrl
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & "                                                "))
-            machineCheckBox = Me.__BuildControl__control10()
-            parser.AddParsedSubObject(machineCheckBox)
+            parser.AddParsedSubObject(Me.__BuildControl__control10())
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & vbCrLf & "                                                "))
-            machineCode = Me.__BuildControl__control11()
-            parser.AddParsedSubObject(machineCode)
+            parser.AddParsedSubObject(Me.__BuildControl__control11())
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & "                                            "))
         End Sub
 
         <DebuggerNonUserCode()>
         Private Sub __BuildControl__control12(ByVal __ctrl As TableItemStyle)
-            Dim style As TableItemStyle = __ctrl
-            Dim width As Unit = New Unit(12.0R, UnitType.Pixel)
-            style.Width = width
+            __ctrl.Width = New Unit(12.0R, UnitType.Pixel)
         End Sub
 
         <DebuggerNonUserCode()>
@@ -170,12 +164,9 @@ Namespace ASP
 
         <DebuggerNonUserCode()>
         Private Sub __BuildControl__control6(ByVal __ctrl As DataGridColumnCollection)
-            Dim codeColumn As BoundColumn = Me.__BuildControl__control7()
-            __ctrl.Add(codeColumn)
-            Dim selectColumn As TemplateColumn = Me.__BuildControl__control8()
-            __ctrl.Add(selectColumn)
-            Dim nameColumn As BoundColumn = Me.__BuildControl__control14()
-            __ctrl.Add(nameColumn)
+            __ctrl.Add(Me.__BuildControl__control7())
+            __ctrl.Add(Me.__BuildControl__control8())
+            __ctrl.Add(Me.__BuildControl__control14())
         End Sub
 
         <DebuggerNonUserCode()>
@@ -185,7 +176,7 @@ Namespace ASP
             grid.TemplateControl = Me
             grid.ApplyStyleSheetSkin(Me)
             grid.ID = "grdMachines"
-            grid.TabIndex = CShort(1)
+            grid.TabIndex = 1
             grid.CssClass = "grdDetails"
             grid.AutoGenerateColumns = False
             Me.__BuildControl__control3(grid.AlternatingItemStyle)
@@ -197,15 +188,11 @@ Namespace ASP
 
         <DebuggerNonUserCode()>
         Private Sub __BuildControl__control2(ByVal __ctrl As Control)
-            Dim selectAll As HtmlInputCheckBox
-            Dim grid As DataGrid
             Dim parser As IParserAccessor = __ctrl
             parser.AddParsedSubObject(Me.CreateResourceBasedLiteralControl(4384, 145, True))
-            selectAll = Me.__BuildControlchkSelectAllMachines()
-            parser.AddParsedSubObject(selectAll)
+            parser.AddParsedSubObject(Me.__BuildControlchkSelectAllMachines())
             parser.AddParsedSubObject(Me.CreateResourceBasedLiteralControl(4529, 118, True))
-            grid = Me.__BuildControlgrdMachines()
-            parser.AddParsedSubObject(grid)
+            parser.AddParsedSubObject(Me.__BuildControlgrdMachines())
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & "                            </div>" & vbCrLf & "                        </div>" & vbCrLf & "                    "))
         End Sub
 
@@ -285,36 +272,23 @@ Namespace ASP
             CType(combo, IAttributeAccessor).SetAttribute("class", "ComboBoxStyle")
             CType(combo, IAttributeAccessor).SetAttribute("style", "width: 45px;")
             combo.ClientIDMode = ClientIDMode.Static
-            Dim item1 As ListItem = Me.__BuildControl__control15()
-            Dim item2, item3, item4, item5, item6, item7 As ListItem
             Dim parser As IParserAccessor = combo
-            parser.AddParsedSubObject(item1)
-            item2 = Me.__BuildControl__control16()
-            parser.AddParsedSubObject(item2)
-            item3 = Me.__BuildControl__control17()
-            parser.AddParsedSubObject(item3)
-            item4 = Me.__BuildControl__control18()
-            parser.AddParsedSubObject(item4)
-            item5 = Me.__BuildControl__control19()
-            parser.AddParsedSubObject(item5)
-            item6 = Me.__BuildControl__control20()
-            parser.AddParsedSubObject(item6)
-            item7 = Me.__BuildControl__control21()
-            parser.AddParsedSubObject(item7)
+            parser.AddParsedSubObject(Me.__BuildControl__control15())
+            parser.AddParsedSubObject(Me.__BuildControl__control16())
+            parser.AddParsedSubObject(Me.__BuildControl__control17())
+            parser.AddParsedSubObject(Me.__BuildControl__control18())
+            parser.AddParsedSubObject(Me.__BuildControl__control19())
+            parser.AddParsedSubObject(Me.__BuildControl__control20())
+            parser.AddParsedSubObject(Me.__BuildControl__control21())
             Return combo
         End Function
 
         <DebuggerNonUserCode()>
         Private Sub __BuildControlContent2(ByVal __ctrl As Control)
-            Dim selectedDate As HtmlInputHidden = Me.__BuildControltxtSelectedDate()
-            Dim panel As UpdatePanel
-            Dim combo As HtmlSelect
             Dim parser As IParserAccessor = __ctrl
-            parser.AddParsedSubObject(selectedDate)
-            panel = Me.__BuildControlUpdatePanel1()
-            parser.AddParsedSubObject(panel)
-            combo = Me.__BuildControlcmbNoMachines()
-            parser.AddParsedSubObject(combo)
+            parser.AddParsedSubObject(Me.__BuildControltxtSelectedDate())
+            parser.AddParsedSubObject(Me.__BuildControlUpdatePanel1())
+            parser.AddParsedSubObject(Me.__BuildControlcmbNoMachines())
             __ctrl.SetRenderMethodDelegate(New RenderMethod(AddressOf Me.__RenderContent2))
         End Sub
 
