@@ -141,23 +141,22 @@ Partial Class AV_AyurvedaHome
             ' ends in the failure text from the Catch.
             nCurrentPage = paramData("Page")
             nDisplayCount = paramData("DisplayCount")
-            Dim NoofMach As String = paramData("Machines")
-            Dim MachArr() As String = NoofMach.Split(",")
+            Dim MachArr() As String = paramData("Machines").Split(",")
             Dim lastDocCode As String = ""
             Dim LastDocSlot As Integer = 0
             Dim machCount As Integer = 0
             Dim slotIndex As Integer = 0
-            Dim machCodes() As DataRow
+            Dim machSchedules() As DataRow
             Dim TimeSlot As Date
             ' Starts at index 1, so the first entry of the comma-separated machine list is never
             ' drawn; with ",M1,M2" the columns are M1 and M2.
             For cnt As Integer = 1 To MachArr.Length - 1
 
-                machCount = dtSch.Select("Machinecode='" & MachArr(cnt).ToString & "'").Count
+                machCount = dtSch.Select("Machinecode='" & MachArr(cnt) & "'").Count
                 lastDocCode = ""
                 LastDocSlot = 0
-                machCodes = dtSch.Select("Machinecode='" & MachArr(cnt).ToString & "'")
-                For Each rowSchedule As DataRow In machCodes
+                machSchedules = dtSch.Select("Machinecode='" & MachArr(cnt) & "'")
+                For Each rowSchedule As DataRow In machSchedules
                     SchSlotsBooked += 1
 
                     ' Each further schedule row of the same machine undoes the increment. Those rows
@@ -761,7 +760,6 @@ Partial Class AV_AyurvedaHome
     Private Shared Function FillAppSummary(ByVal _dtApp As DataTable, ByVal dFromdate As Date, ByVal dToDate As Date, Optional ByVal MachCode As String = "") As String
         Dim Cnt As Integer = 0
         Dim strAppSummary As New Text.StringBuilder
-        Dim ReturnData As String
 
         strAppSummary.AppendLine("   <h1 class='AppStatus'>Appointment Summary</h1>")
         ' Appointments excludes cancelled rows, while Total below counts every row. A row whose
@@ -794,9 +792,7 @@ Partial Class AV_AyurvedaHome
 
         strAppSummary.AppendLine(" <input type='hidden' id='txtSelectedDoctors' value='" & HttpUtility.HtmlEncode(MachCode) & "'>")
 
-        ReturnData = strAppSummary.ToString
-
-        Return ReturnData
+        Return strAppSummary.ToString
     End Function
 
 End Class
